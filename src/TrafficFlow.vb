@@ -10,12 +10,12 @@ Public Class TrafficFlow
     Dim vehbadheading As Integer
     Dim vehbadspeed As Integer
     Dim ped1 As Ped
-    Dim count1 As Integer
-    Dim count2 As Integer
+    Dim taxisFound As Integer
+    Dim taxisDeleted As Integer
 
     Sub New()
-        count1 = 0
-        count2 = 0
+        taxisFound = 0
+        taxisDeleted = 0
         ' Milliseconds, so the check runs about every 6 seconds.
         Interval = 6000
     End Sub
@@ -35,7 +35,7 @@ Public Class TrafficFlow
 
                     'This code is used to catch most (or maybe all) of invalid taxi cabs off screen,
                     'then re-spawning almost dentical new taxi cab somewhere away.
-                    count1 += 1
+                    taxisFound += 1
                     ' These must be read before Delete, because Spawncar uses these fields to
                     ' place the new car.
                     vehbadpos = car.Position
@@ -49,11 +49,11 @@ Public Class TrafficFlow
             End If
         Next
         'Capture the number of taxi cabs deleted at each check cycle:  Debug purpose
-        GTA.Game.Console.Print(count1 & " Taxi cabs found in this tick.")
-        count2 = count2 + count1
-        GTA.Game.Console.Print(count2 & " Taxi cabs deleted in total.")
-        ' Reset so the next tick's count starts at zero; count2 keeps the running total.
-        count1 = 0
+        GTA.Game.Console.Print(taxisFound & " Taxi cabs found in this tick.")
+        taxisDeleted = taxisDeleted + taxisFound
+        GTA.Game.Console.Print(taxisDeleted & " Taxi cabs deleted in total.")
+        ' Reset so the next tick's count starts at zero; taxisDeleted keeps the running total.
+        taxisFound = 0
     End Sub
 
     'Spawncar: This subroutine is used to respawn the deleted taxi or taxi2 cabs elsewhere.
