@@ -9,7 +9,7 @@ Public Class TrafficFlow
     Dim vehbadpos As Vector3
     Dim vehbadheading As Integer
     Dim vehbadspeed As Integer
-    Dim ped1 As Ped
+    Dim driver As Ped
     Dim taxisFound As Integer
     Dim taxisDeleted As Integer
 
@@ -69,35 +69,35 @@ Public Class TrafficFlow
         If (Exists(cargen) = True) Then
             ' The driver spawns anywhere within 200 units of the player; WarpIntoVehicle then
             ' puts it in the driver seat.
-            ped1 = GTA.World.CreatePed(RandomPedModel, Player.Character.Position.Around(200), RelationshipGroup.Civillian_Male)
+            driver = GTA.World.CreatePed(RandomPedModel, Player.Character.Position.Around(200), RelationshipGroup.Civillian_Male)
 
-            If Exists(ped1) Then
+            If Exists(driver) Then
                 cargen.Heading = vehbadheading
                 cargen.NeedsToBeHotwired = False
                 cargen.EngineRunning = True
                 cargen.Speed = vehbadspeed
-                ped1.WarpIntoVehicle(cargen, VehicleSeat.Driver)
-                ped1.Task.CruiseWithVehicle(cargen, 20, True)
-                ped1.Task.AlwaysKeepTask = True
+                driver.WarpIntoVehicle(cargen, VehicleSeat.Driver)
+                driver.Task.CruiseWithVehicle(cargen, 20, True)
+                driver.Task.AlwaysKeepTask = True
                 ' The car and driver are released only after the driver has been seated and
                 ' given its cruise task.
                 cargen.NoLongerNeeded()
-                ped1.NoLongerNeeded()
+                driver.NoLongerNeeded()
             Else
                 'This code is here just to ensure that a car can be spawned even so ped is not valid:
                 'In rare cases a ped can sometimes be invalid
-                ped1 = GTA.World.CreatePed("m_y_street_01", Player.Character.Position.Around(200), RelationshipGroup.Civillian_Male)
+                driver = GTA.World.CreatePed("m_y_street_01", Player.Character.Position.Around(200), RelationshipGroup.Civillian_Male)
 
-                If Exists(ped1) = True Then
+                If Exists(driver) = True Then
                     cargen.Heading = vehbadheading
                     cargen.NeedsToBeHotwired = False
                     cargen.EngineRunning = True
                     cargen.Speed = vehbadspeed
-                    ped1.WarpIntoVehicle(cargen, VehicleSeat.Driver)
-                    ped1.Task.CruiseWithVehicle(cargen, 20, True)
-                    ped1.Task.AlwaysKeepTask = True
+                    driver.WarpIntoVehicle(cargen, VehicleSeat.Driver)
+                    driver.Task.CruiseWithVehicle(cargen, 20, True)
+                    driver.Task.AlwaysKeepTask = True
                     cargen.NoLongerNeeded()
-                    ped1.NoLongerNeeded()
+                    driver.NoLongerNeeded()
                 End If
             End If
         End If
